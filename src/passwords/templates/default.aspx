@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="default.aspx.vb" Inherits="passwords_templates_default" ValidateRequest="true" ViewStateEncryptionMode="Always" %>
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="default.aspx.vb" Inherits="passwords_templates_default" ValidateRequest="true" ViewStateEncryptionMode="Always" %>
 
 <!DOCTYPE html>
 
@@ -186,7 +186,7 @@
         </FilterMenu>
     </telerik:RadGrid>
         <asp:SqlDataSource ID="SqlDataSource2" runat="server" 
-            ProviderName="System.Data.SqlClient" 
+            ProviderName="<%$ ConnectionStrings:PasswordstateConnectionString.ProviderName %>" 
             SelectCommand="SELECT PasswordLists.PasswordListID, PasswordLists.PasswordList, PasswordLists.Description, PasswordLists.ImageFileName, PasswordLists.TreePath FROM [PasswordLists] INNER JOIN LinkedPasswordLists ON LinkedPasswordLists.PasswordListID = PasswordLists.PasswordListID INNER JOIN PasswordListTemplates ON PasswordListTemplates.PasswordListTemplateID = LinkedPasswordLists.PasswordListTemplateID WHERE (PasswordListTemplates.PasswordListTemplateID = @PasswordListTemplateID) ORDER BY PasswordList"
             ConnectionString="<%$ ConnectionStrings:PasswordstateConnectionString %>" >
             <SelectParameters>
