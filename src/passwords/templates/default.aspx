@@ -84,7 +84,7 @@
                     <ItemTemplate>
         <telerik:RadMenu ID="RadMenu1" runat="server" Skin="Metro" style="padding-left: 15px; z-index: 10;" OnClientItemClicking="onGridMenuClicked" BorderColor="Transparent" BackColor="Transparent" ForeColor="Transparent" ClickToOpen="true" ExpandAnimation-Duration="1" CollapseAnimation-Duration="1" OnItemClick="RadMenu1_ItemClick">
             <Items>
-                <telerik:RadMenuItem GroupSettings-OffsetY="2" GroupSettings-OffsetX="1" PostBack="false" style="height:18px; margin-top: -2px; cursor: pointer;" ImageUrl="~/images/action3.png" HoveredImageUrl="~/images/action3_hover.png" ExpandedImageUrl="~/images/action3_expanded.png">
+                <telerik:RadMenuItem Value="RootMenu" GroupSettings-OffsetY="2" GroupSettings-OffsetX="1" PostBack="false" style="height:18px; margin-top: -2px; cursor: pointer;" ImageUrl="~/images/action3.png" HoveredImageUrl="~/images/action3_hover.png" ExpandedImageUrl="~/images/action3_expanded.png">
                     <Items>
                         <telerik:RadMenuItem FocusedCssClass="BaseColor" Text="View Permissions" ImageUrl="~/images/black-user-accounts-16.png" style="cursor: pointer;" />
                         <telerik:RadMenuItem FocusedCssClass="BaseColor" Text="Linked Password Lists" ImageUrl="~/images/black-link-16.png" style="cursor: pointer;" />
