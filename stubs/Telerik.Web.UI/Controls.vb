@@ -23,21 +23,12 @@ Public Class RadCodeBlock
     Inherits Control
 End Class
 
-<ParseChildren(True)>
+' full postbacks stand in for ajax requests: its settings are dropped and nothing is rendered
 Public Class RadAjaxManager
-    Inherits Control
-    Public Property AsyncPostBackTimeout As Integer
-    Public ReadOnly Property AjaxSettings As New List(Of AjaxSetting)
-End Class
+    Inherits Panel
 
-<ParseChildren(True)>
-Public Class AjaxSetting
-    Public Property AjaxControlID As String
-    Public ReadOnly Property UpdatedControls As New List(Of AjaxUpdatedControl)
-End Class
-
-Public Class AjaxUpdatedControl
-    Public Property ControlID As String
+    Protected Overrides Sub Render(writer As HtmlTextWriter)
+    End Sub
 End Class
 
 ' what the menu and the combo box share: a div with a list of items, whose clicks call the page's client handler
@@ -141,10 +132,7 @@ Public Class RadMenu
 End Class
 
 Public Class RadComboBoxItem
-    Inherits WebControl
-    Public Property Text As String = ""
-    Public Property Value As String = ""
-    Public Property ImageUrl As String
+    Inherits RadMenuItem
 End Class
 
 Public Class RadComboBoxSelectedIndexChangedEventArgs
@@ -170,11 +158,6 @@ Public Class RadComboBox
             ViewState("index") = Items.FindIndex(Function(i) i.Value = value OrElse i.Value = "" AndAlso i.Text = value)
         End Set
     End Property
-
-    Protected Overrides Sub AddAttributesToRender(writer As HtmlTextWriter)
-        MyBase.AddAttributesToRender(writer)
-        writer.AddStyleAttribute("display", "inline-block")
-    End Sub
 
     Protected Overrides Sub RenderContents(writer As HtmlTextWriter)
         Dim selected = Items(If(ViewState("index"), 0))

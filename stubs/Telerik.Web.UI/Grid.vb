@@ -21,7 +21,8 @@ Public Class RadGrid
 
     <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property MasterTableView As New GridTableView(Me)
     <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property GroupingSettings As New GridGroupingSettings
-    <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property ClientSettings As New GridClientSettings
+    ' client-side settings, which the stand-in has no use for: their attributes and elements are dropped
+    <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property ClientSettings As New Panel
     <PersistenceMode(PersistenceMode.InnerProperty)> Public ReadOnly Property FilterMenu As New GridFilterMenu
     Public Property DataSource As Object
     Public Property AllowSorting As Boolean
@@ -300,29 +301,12 @@ Public Class GridGroupingSettings
     Public Property CaseSensitive As Boolean = True
 End Class
 
-' the grid's client-side settings, which the stand-in has no use for: its attributes are dropped
-Public Class GridClientSettings
-    Implements IAttributeAccessor
-    Public ReadOnly Property Selecting As GridClientSettings = Me
-    Public ReadOnly Property Resizing As GridClientSettings = Me
-    Public ReadOnly Property CollapseAnimation As GridClientSettings = Me
-
-    Public Function GetAttribute(key As String) As String Implements IAttributeAccessor.GetAttribute
-        Return Nothing
-    End Function
-
-    Public Sub SetAttribute(key As String, value As String) Implements IAttributeAccessor.SetAttribute
-    End Sub
-End Class
-
-<ParseChildren(True)>
 Public Class GridFilterMenu
-    Inherits WebControl
+    Inherits Panel
     Public ReadOnly Property Items As New List(Of RadMenuItem)
-    Public ReadOnly Property CollapseAnimation As New GridClientSettings
 
     Public Sub New()
-        For Each name In "NoFilter Contains DoesNotContain StartsWith EndsWith EqualTo NotEqualTo GreaterThan LessThan GreaterThanOrEqualTo LessThanOrEqualTo IsEmpty NotIsEmpty IsNull NotIsNull".Split(" "c)
+        For Each name In "NoFilter Contains DoesNotContain StartsWith EndsWith EqualTo NotEqualTo GreaterThan LessThan GreaterThanOrEqualTo LessThanOrEqualTo IsEmpty IsNull".Split(" "c)
             Items.Add(New RadMenuItem With {.Text = name})
         Next
     End Sub
