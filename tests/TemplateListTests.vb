@@ -104,7 +104,7 @@ Public Class TemplateListTests
         Assert.Equal("AAA", Page.Rows(0))
         Assert.Equal("alice" & vbTab & "A", Site.Sql("SELECT UserID, Permissions FROM PasswordListTemplatePermissions p, PasswordListTemplates t " &
             "WHERE t.PasswordListTemplateID = p.PasswordListTemplateID AND t.PasswordList IN ('AAA', '')"))
-        Site.Sql("DELETE FROM PasswordListTemplates WHERE PasswordList = 'AAA'")
+        Page.PostBack(Page.Control("AAA", "RadMenu1"), "0:2")
     End Sub
 
     <Fact>
