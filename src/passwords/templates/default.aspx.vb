@@ -31,7 +31,7 @@ Partial Class passwords_templates_default
 
 #Region "Grid Actions"
     Protected Sub RadMenu1_ItemClick(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadMenuEventArgs)
-        Dim PasswordListTemplateIDAndPasswordList As String = e.Item.Value.ToString()
+        Dim PasswordListTemplateIDAndPasswordList As String = e.Item.Value
         Dim ArrayPasswordListTemplateIDAndPasswordList() As String = PasswordListTemplateIDAndPasswordList.Split("¿"c)
         Session("PasswordList") = ArrayPasswordListTemplateIDAndPasswordList(1)
         Session("PasswordListTemplateID") = ArrayPasswordListTemplateIDAndPasswordList(0)
@@ -59,11 +59,11 @@ Partial Class passwords_templates_default
             Dim Description As String
             Dim Inbuilt As String
 
-            Dim PasswordListTemplateID As String = CType(DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordListTemplateID").ToString(), System.String)
-            PasswordList = CType(DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordList").ToString(), System.String)
-            Description = CType(DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Description").ToString(), System.String)
-            Dim Permissions As String = CType(DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Permissions").ToString(), System.String)
-            Inbuilt = CType(DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Inbuilt").ToString(), System.String)
+            Dim PasswordListTemplateID As String = DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordListTemplateID").ToString()
+            PasswordList = DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("PasswordList").ToString()
+            Description = DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Description").ToString()
+            Dim Permissions As String = DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Permissions").ToString()
+            Inbuilt = DirectCast(e.Item, Telerik.Web.UI.GridDataItem).OwnerTableView.DataKeyValues(e.Item.ItemIndex)("Inbuilt").ToString()
 
             Dim strValue As String = PasswordListTemplateID & "¿" & PasswordList & "¿" & Description & "¿" & Inbuilt
             RadMenu1.FindItemByText("View Permissions").Value = strValue
@@ -153,18 +153,18 @@ Partial Class passwords_templates_default
 
 #Region "Grid Actions"
     Protected Sub GridActionsComboBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As Telerik.Web.UI.RadComboBoxSelectedIndexChangedEventArgs) Handles GridActionsComboBox.SelectedIndexChanged
-        Dim intPageSize As String = GridActionsComboBox.SelectedValue
+        Dim strPageSize As String = GridActionsComboBox.SelectedValue
 
-        If intPageSize = "0" Then
+        If strPageSize = "0" Then
             RadGrid1.AllowPaging = False
-        ElseIf intPageSize = "Save" Then
-            intPageSize = RadGrid1.PageSize
+        ElseIf strPageSize = "Save" Then
+            strPageSize = RadGrid1.PageSize
         Else
             RadGrid1.AllowPaging = True
-            RadGrid1.PageSize = CInt(intPageSize)
+            RadGrid1.PageSize = CInt(strPageSize)
         End If
 
-        GridSetting.SaveGridSettings("PasswordListTemplates", Session("ScreenResolution"), RadGrid1, CInt(intPageSize))
+        GridSetting.SaveGridSettings("PasswordListTemplates", Session("ScreenResolution"), RadGrid1, CInt(strPageSize))
 
         RadGrid1.CurrentPageIndex = 0
         RadGrid1.Rebind()
@@ -172,7 +172,7 @@ Partial Class passwords_templates_default
         GridActionsComboBox.SelectedValue = "Grid Layout Actions..."
 
         Dim DisplayPopup As String = "displayPopupMessage('Grid Settings Successfully Saved.');"
-        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", DisplayPopup.ToString(), True)
+        ScriptManager.RegisterStartupScript(Me, Me.GetType(), "runJavaScript", DisplayPopup, True)
     End Sub
 #End Region
 
